@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class Form1
     Inherits System.Windows.Forms.Form
 
@@ -14,6 +15,7 @@ Partial Class Form1
         '
         'btnSet
         '
+        Me.btnSet.BackColor = System.Drawing.SystemColors.Control
         Me.btnSet.Font = New System.Drawing.Font("Tahoma", 14.25!, System.Drawing.FontStyle.Bold)
         Me.btnSet.Location = New System.Drawing.Point(116, 113)
         Me.btnSet.Name = "btnSet"
