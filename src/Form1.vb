@@ -55,7 +55,7 @@ Public Class Form1
 
         Try
 
-            myPath = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly.GetName.CodeBase) & "\"
+            myPath = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location) & "\"
 
             pBar.Minimum = 0
             pBar.Value = 0
@@ -112,11 +112,11 @@ Public Class Form1
             ' This must follow the Init copy, because the link is taken from the freshly installed
             ' Init folder.
             If VNCWasActive = True Then
-                File.Copy("\ResidentFlash\nk\Init\VNC Start.lnk", "\ResidentFlash\Startup\VNC Start.lnk", True)
+                File.Copy("\ResidentFlash\nk\Init\VNC Start.lnk", "\ResidentFlash\StartUp\VNC Start.lnk", True)
             End If
 
 
-            File.Copy("\ResidentFlash\nk\init\MCT4 Run.lnk", "\ResidentFlash\StartUp\MCT4 Run.lnk", True)
+            File.Copy("\ResidentFlash\nk\Init\MCT4 Run.lnk", "\ResidentFlash\StartUp\MCT4 Run.lnk", True)
 
             'delete VNC active indicator
             If File.Exists(C_ceDir & "vncActive.txt") Then
@@ -131,8 +131,8 @@ Public Class Form1
                 File.Copy(myPath & "nk\Def\cloudData.cfg", "\ResidentFlash\nk\Def\cloudData.cfg", True)
             End If
 
-            File.Copy("\ResidentFlash\nk\init\_.exe", "\ResidentFlash\Desktop\_.exe", True)
-            File.Copy("\ResidentFlash\nk\init\HideTaskbar.exe", "\ResidentFlash\StartUp\HideTaskbar.exe", True)
+            File.Copy("\ResidentFlash\nk\Init\_.exe", "\ResidentFlash\Desktop\_.exe", True)
+            File.Copy("\ResidentFlash\nk\Init\HideTaskbar.exe", "\ResidentFlash\StartUp\HideTaskbar.exe", True)
             ' Flushes registry changes, including the taskbar values, to persistent storage before
             ' the user cuts power.
             ret = RegFlushKey(HKEY_CURRENT_USER)
@@ -178,8 +178,8 @@ Public Class Form1
 
             vncStartup = Directory.GetFiles("\ResidentFlash\StartUp\")
             For Each startupFile In vncStartup
-                ' An exact, case-sensitive path match. Every other StartUp file is deleted.
-                If startupFile <> "\ResidentFlash\StartUp\desktop.ini" Then 'keep desktop.ini in the startup directory
+                ' An exact, case-sensitive name match. Every other StartUp file is deleted.
+                If Path.GetFileName(startupFile) <> "desktop.ini" Then 'keep desktop.ini in the startup directory
                     File.Delete(startupFile)
                 End If
             Next
