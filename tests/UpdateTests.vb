@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports Xunit
-
 ''' <summary>
 ''' Drives Start as a user does, on the device folder \ResidentFlash and the taskbar values, with
 ''' the sample package that the build puts beside the tests' copy of the program.
