@@ -16,13 +16,10 @@ Public Class Form1
     Private Const C_ceDir As String = "\ResidentFlash\"
 
     'used for registry focus
-    Private Const HKEY_CLASSES_ROOT As Integer = -2147483648
-    ''' <summary>
-    ''' Win32 predefined root handles as signed Integers; -2147483647 is &amp;H80000001.
-    ''' </summary>
-    Private Const HKEY_CURRENT_USER As Integer = -2147483647
-    Private Const HKEY_LOCAL_MACHINE As Integer = -2147483646
-    Private Const HKEY_USERS As Integer = -2147483645
+    Private Const HKEY_CLASSES_ROOT As Integer = &H80000000
+    Private Const HKEY_CURRENT_USER As Integer = &H80000001
+    Private Const HKEY_LOCAL_MACHINE As Integer = &H80000002
+    Private Const HKEY_USERS As Integer = &H80000003
 
     Declare Function RegFlushKey Lib "CoreDll.dll" (ByVal hkey As Integer) As Integer
 
