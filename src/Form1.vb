@@ -294,19 +294,16 @@ Public Class Form1
     Private Function writeTaskbarReg() As Boolean
 
         Dim keyV As RegistryKey
-        Dim taskbardefault As Integer
 
 
         'modify registry to make taskbar disappear
         Try
             keyV = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Shell\AutoHide")
-            taskbardefault = Convert.ToInt32("0")
-            keyV.SetValue("Default", taskbardefault)
+            keyV.SetValue("Default", 0)
             keyV.Close()
 
             keyV = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Shell\OnTop")
-            taskbardefault = Convert.ToInt32("0")
-            keyV.SetValue("Default", taskbardefault)
+            keyV.SetValue("Default", 0)
             keyV.Close()
 
             writeTaskbarReg = True
